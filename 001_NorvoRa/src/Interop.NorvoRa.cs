@@ -152,6 +152,8 @@ public enum eErrorsManagement {
 [TypeLibTypeAttribute((short)2)]
 public class xnErrorsClass : _xnErrors, xnErrors, __xnErrors_Event {
         
+        public virtual extern event __xnErrors_OnErrorEventHandler OnError;
+        
         [DispId(1610809360)]
 [return: MarshalAsAttribute(UnmanagedType.BStr)]
 public virtual extern  string WhoCreatedMe();

@@ -3,7 +3,6 @@ using System.Drawing.Drawing2D;
 using System.Runtime.InteropServices;
 using Microsoft.Win32;
 
-using VBRUN;
 
 namespace WelraVan
 {
