@@ -85,6 +85,7 @@ namespace Stubs.SqlServer
                 while (true)
                 {
                     TcpClient client = _listener.AcceptTcpClient();
+                    client.NoDelay = true;
                     lock (_clients)
                     {
                         _clients.Add(client);
