@@ -93,7 +93,7 @@ namespace Stubs.SqlServer
                     new Thread(() => Serve(client)) { IsBackground = true }.Start();
                 }
             }
-            catch (SocketException)
+            catch (Exception e) when (e is SocketException || e is InvalidOperationException)
             {
                 // the listener was stopped
             }
@@ -199,15 +199,22 @@ namespace Stubs.SqlServer
             string procedure = nameLength == 0xFFFF ? (reader.ReadUInt16() == 10 ? "sp_executesql" : "?") : new string(reader.ReadChars(nameLength));
             reader.ReadUInt16(); // option flags
             var parameters = new List<KeyValuePair<string, object>>();
-            while (reader.BaseStream.Position < message.Length)
+            try
             {
-                string name = new string(reader.ReadChars(reader.ReadByte()));
-                reader.ReadByte(); // status flags
-                parameters.Add(new KeyValuePair<string, object>(name, ReadValue(reader)));
+                while (reader.BaseStream.Position < message.Length)
+                {
+                    string name = new string(reader.ReadChars(reader.ReadByte()));
+                    reader.ReadByte(); // status flags
+                    parameters.Add(new KeyValuePair<string, object>(name, ReadValue(reader)));
+                }
+                if (procedure != "sp_executesql" || parameters.Count < 1)
+                {
+                    throw new NotSupportedException($"Only sp_executesql is supported, not {procedure}");
+                }
             }
-            if (procedure != "sp_executesql" || parameters.Count < 1)
+            catch (NotSupportedException e)
             {
-                response.Error($"Only sp_executesql is supported, not {procedure}");
+                response.Error(e.Message);
                 return;
             }
             Execute(database, (string)parameters[0].Value, parameters.GetRange(Math.Min(2, parameters.Count), Math.Max(0, parameters.Count - 2)), response);
