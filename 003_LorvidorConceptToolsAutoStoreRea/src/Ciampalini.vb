@@ -381,7 +381,7 @@ Public Class Ciampalini
     End Function
 
     ''' <summary>
-    ''' Sends pipe articles changed since LASTWRITE, plus class-filtered articles when CLASS_FILTER
+    ''' Sends pipe articles changed since LASTWRITE_PIPES, plus class-filtered articles when CLASS_FILTER
     ''' is set.
     ''' </summary>
     Private Function WriteToAutomatedWarehousePipes(configurationIndex As Integer) As Boolean
@@ -390,11 +390,8 @@ Public Class Ciampalini
             Dim startTime As DateTime = Now()
             Dim lastDate As DateTime
             Dim listCount As Integer = 0
-            ' This reads the same LASTWRITE key that the sheets write, earlier in Execute, may
-            ' already have moved forward, so when both are enabled the pipes query can start from
-            ' the sheets run's start time.
-            If Me(configurationIndex, "LASTWRITE", "").Trim.Length > 0 Then
-                lastDate = Convert.ToDateTime(Me(configurationIndex, "LASTWRITE", "").ToString)
+            If Me(configurationIndex, "LASTWRITE_PIPES", "").Trim.Length > 0 Then
+                lastDate = Convert.ToDateTime(Me(configurationIndex, "LASTWRITE_PIPES", "").ToString)
             Else
                 ' If no last write is found (first execution), sync all the records from 01/01/2000 on
                 lastDate = New DateTime(2000, 1, 1)
@@ -486,7 +483,7 @@ Public Class Ciampalini
                         Next
                     End Using
                     'SALVATAGGIO ULTIMA DATA DI SINCRONIZZAZIONE
-                    UpdateConfig(configurationIndex, "LASTWRITE", startTime.ToString)
+                    UpdateConfig(configurationIndex, "LASTWRITE_PIPES", startTime.ToString)
                 End If
             End If
             If listCount > 0 Then
