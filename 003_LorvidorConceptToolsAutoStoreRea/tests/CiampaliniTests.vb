@@ -23,6 +23,7 @@ Public Class CiampaliniTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         _server.Dispose()
+        SqlClient.SqlConnection.ClearAllPools()
         Directory.Delete(_folder, True)
     End Sub
 
@@ -155,6 +156,19 @@ Public Class CiampaliniTests
         Call New Ciampalini("Ciampalini").Execute()
 
         Assert.Equal({"L1", "P1"}, Rows("WAREHOUSE", "SELECT XART FROM SSAARTI ORDER BY XART"))
+    End Sub
+
+    <Fact>
+    Public Sub AFirmsTablesTakeItsPrefixInPlaceOfTheTemplatePrefix()
+        Rows("CONCEPT", "CREATE TABLE A02_UBI_ICO (CDMAG NVARCHAR(10), CDUBI NVARCHAR(50))")
+        Dim i As New Insert("A01_UBI_ICO", Main.SqlHandler, Nothing, "02", "A01", "_")
+        i.Columns.Add("CDUBI", "U2")
+        i.Execute()
+        Dim q As New Query(Main.SqlHandler)
+        q.Sql.Append("SELECT CDUBI FROM A01_UBI_ICO")
+
+        Assert.Equal("U2", CStr(q.ExecuteScalar("02")))
+        Assert.Null(q.ExecuteScalar(""))
     End Sub
 
     <Fact>
