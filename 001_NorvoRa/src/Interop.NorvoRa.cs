@@ -10,9 +10,9 @@ namespace NorvoRa {
         
         public int m_dwCookie;
         
-        public void OnError(int a, string b, string c, string d, int e, int f) {
+        public void OnError(int ErrNumber, string ErrDescription, string ErrSource, string ErrHelpFile, int ErrHelpContext, int LastDllError) {
             if ((this.m_OnErrorDelegate != null)) {
-                this.m_OnErrorDelegate(a, b, c, d, e, f);
+                this.m_OnErrorDelegate(ErrNumber, ErrDescription, ErrSource, ErrHelpFile, ErrHelpContext, LastDllError);
                 return;
             }
         }

@@ -80,51 +80,51 @@ namespace WelraVan
         }
 
         #region __xnDialogs Members
-        public void WMCommand([In] int a, [In, Out] ref int b, [In, Out] ref int c)
+        public void WMCommand([In] int hDlg, [In, Out] ref int wParam, [In, Out] ref int lParam)
         {
                 if (m_WMCommandDelegate != null) 
                 {
-                    m_WMCommandDelegate(a, ref b, ref c);
+                    m_WMCommandDelegate(hDlg, ref wParam, ref lParam);
                     return;
                 }
             }
-        public void InitDialog([In] int a)
+        public void InitDialog([In] int hDlg)
         {
                 if (m_InitDialogDelegate != null) 
                 {
-                    m_InitDialogDelegate(a);
+                    m_InitDialogDelegate(hDlg);
                     return;
                 }
             }
-        public void FileChange([In] int a)
+        public void FileChange([In] int hDlg)
         {
                 if (m_FileChangeDelegate != null) 
                 {
-                    m_FileChangeDelegate(a);
+                    m_FileChangeDelegate(hDlg);
                     return;
                 }
             }
-        public void FolderChange([In] int a)
+        public void FolderChange([In] int hDlg)
         {
                 if (m_FolderChangeDelegate != null) 
                 {
-                    m_FolderChangeDelegate(a);
+                    m_FolderChangeDelegate(hDlg);
                     return;
                 }
             }
-        public void DialogOK([In, Out] ref bool a)
+        public void DialogOK([In, Out] ref bool bCancel)
         {
                 if (m_DialogOKDelegate != null) 
                 {
-                    m_DialogOKDelegate(ref a);
+                    m_DialogOKDelegate(ref bCancel);
                     return;
                 }
             }
-        public void TypeChange([In] int a)
+        public void TypeChange([In] int hDlg)
         {
                 if (m_TypeChangeDelegate != null) 
                 {
-                    m_TypeChangeDelegate(a);
+                    m_TypeChangeDelegate(hDlg);
                     return;
                 }
             }
@@ -457,9 +457,9 @@ sealed internal partial class __xnDialogs_EventProvider : __xnDialogs_Event, IDi
 
 
         #region __xnDialogs_EventProvider Members
-        public __xnDialogs_EventProvider(Object a)
+        public __xnDialogs_EventProvider(Object pContainer)
         {
-            this.m_ConnectionPointContainer = (IConnectionPointContainer)a;
+            this.m_ConnectionPointContainer = (IConnectionPointContainer)pContainer;
         }
          
         public void Dispose()

@@ -101,9 +101,9 @@ namespace WelraVan
 
 
         #region __xnTimer_EventProvider Members
-        public __xnTimer_EventProvider(Object a)
+        public __xnTimer_EventProvider(Object pContainer)
         {
-            this.m_ConnectionPointContainer = (IConnectionPointContainer)a;
+            this.m_ConnectionPointContainer = (IConnectionPointContainer)pContainer;
         }
          
         public void Dispose()
