@@ -28,7 +28,7 @@ namespace NorvoRa {
         private System.Runtime.InteropServices.ComTypes.IConnectionPoint m_ConnectionPoint;
         private void Init() {
             System.Runtime.InteropServices.ComTypes.IConnectionPoint pCP = null;
-            System.Guid tmp_iid = new System.Guid(new byte[] {
+            System.Guid iid = new System.Guid(new byte[] {
                         216,
                         158,
                         187,
@@ -45,8 +45,8 @@ namespace NorvoRa {
                         97,
                         101,
                         20});
-            this.m_ConnectionPointContainer.FindConnectionPoint(ref tmp_iid, out pCP);
-            this.m_ConnectionPoint = ((System.Runtime.InteropServices.ComTypes.IConnectionPoint)(pCP));
+            this.m_ConnectionPointContainer.FindConnectionPoint(ref iid, out pCP);
+            this.m_ConnectionPoint = pCP;
             this.m_aEventSinkHelpers = new System.Collections.ArrayList();
         }
         
@@ -149,7 +149,7 @@ public enum eErrorsManagement {
 [ComSourceInterfacesAttribute("NorvoRa.__xnErrors\0\0")]
 [GuidAttribute("870F597B-A997-4652-98CF-B81266D0E99F")]
 [ClassInterfaceAttribute(ClassInterfaceType.None)]
-[TypeLibTypeAttribute((short)2)]
+[TypeLibTypeAttribute(TypeLibTypeFlags.FCanCreate)]
 public class xnErrorsClass : _xnErrors, xnErrors, __xnErrors_Event {
         
         public virtual extern event __xnErrors_OnErrorEventHandler OnError;

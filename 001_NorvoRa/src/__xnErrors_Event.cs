@@ -9,7 +9,7 @@ namespace NorvoRa {
 
     [ComEventInterfaceAttribute(typeof(__xnErrors), typeof(__xnErrors_EventProvider))]
     [ComVisibleAttribute(false)]
-    [TypeLibTypeAttribute((short)16)]
+    [TypeLibTypeAttribute(TypeLibTypeFlags.FHidden)]
     public interface __xnErrors_Event {
         event __xnErrors_OnErrorEventHandler OnError;
     }

@@ -5,7 +5,7 @@ namespace WelraVan
 {
     [ComEventInterface(typeof(__xnDialogs), typeof(__xnDialogs_EventProvider))]
     [ComVisible(false)]
-    [TypeLibType(16)]
+    [TypeLibType(TypeLibTypeFlags.FHidden)]
     public interface __xnDialogs_Event
     {
         event __xnDialogs_WMCommandEventHandler WMCommand;

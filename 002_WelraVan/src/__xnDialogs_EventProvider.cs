@@ -9,7 +9,7 @@ namespace WelraVan
     [TypeLibType(4240)]
     [ComImport()]
     [Guid("6F4EBD24-7828-404D-B2A0-299EB48580A1")]
-    [InterfaceType(2)]
+    [InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     public interface __xnDialogs
     {
         [DispId(1)]
@@ -62,7 +62,7 @@ namespace WelraVan
     [ComVisible(false)]
     public delegate void __xnDialogs_DialogCloseEventHandler();
 
-    [ClassInterface((short)0)]
+    [ClassInterface(ClassInterfaceType.None)]
     [TypeLibType(TypeLibTypeFlags.FHidden)]
     public sealed class __xnDialogs_SinkHelper : __xnDialogs
     {
@@ -148,9 +148,9 @@ sealed internal partial class __xnDialogs_EventProvider : __xnDialogs_Event, IDi
         private void Init()
         {
             IConnectionPoint pCP = null;
-            Guid tmp = new Guid(new byte[] { 0x24, 0xBD, 0x4E, 0x6F, 0x28, 0x78, 0x4D, 0x40, 0xB2, 0xA0, 0x29, 0x9E, 0xB4, 0x85, 0x80, 0xA1 });
-            this.m_ConnectionPointContainer.FindConnectionPoint(ref tmp, out pCP);
-            this.m_ConnectionPoint = (IConnectionPoint)pCP;
+            Guid iid = new Guid(new byte[] { 0x24, 0xBD, 0x4E, 0x6F, 0x28, 0x78, 0x4D, 0x40, 0xB2, 0xA0, 0x29, 0x9E, 0xB4, 0x85, 0x80, 0xA1 });
+            this.m_ConnectionPointContainer.FindConnectionPoint(ref iid, out pCP);
+            this.m_ConnectionPoint = pCP;
             this.m_aEventSinkHelpers = new ArrayList();
         }
         public void add_WMCommand(__xnDialogs_WMCommandEventHandler handler)

@@ -5,7 +5,7 @@ namespace WelraVan
 {
     [ComEventInterface(typeof(__xnTimer), typeof(__xnTimer_EventProvider))]
     [ComVisible(false)]
-    [TypeLibType(16)]
+    [TypeLibType(TypeLibTypeFlags.FHidden)]
     public interface __xnTimer_Event
     {
         event __xnTimer_OnTimerEventHandler OnTimer;

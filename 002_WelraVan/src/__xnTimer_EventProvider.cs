@@ -9,7 +9,7 @@ namespace WelraVan
     [TypeLibType(4240)]
     [ComImport()]
     [Guid("1E6A85C4-68C4-40F5-A8E0-2A50F65747A4")]
-    [InterfaceType(2)]
+    [InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     public interface __xnTimer
     {
         [DispId(1)]
@@ -21,7 +21,7 @@ namespace WelraVan
     public delegate void __xnTimer_OnTimerEventHandler();
 
     [TypeLibType(TypeLibTypeFlags.FHidden)]
-    [ClassInterface((short)0)]
+    [ClassInterface(ClassInterfaceType.None)]
     public sealed class __xnTimer_SinkHelper : __xnTimer
     {
         public __xnTimer_OnTimerEventHandler m_OnTimerDelegate = null;
@@ -50,9 +50,9 @@ namespace WelraVan
         private void Init()
         {
             IConnectionPoint pCP = null;
-            Guid tmp = new Guid(new byte[] { 0xC4, 0x85, 0x6A, 0x1E, 0xC4, 0x68, 0xF5, 0x40, 0xA8, 0xE0, 0x2A, 0x50, 0xF6, 0x57, 0x47, 0xA4 });
-            this.m_ConnectionPointContainer.FindConnectionPoint(ref tmp, out pCP);
-            this.m_ConnectionPoint = (IConnectionPoint)pCP;
+            Guid iid = new Guid(new byte[] { 0xC4, 0x85, 0x6A, 0x1E, 0xC4, 0x68, 0xF5, 0x40, 0xA8, 0xE0, 0x2A, 0x50, 0xF6, 0x57, 0x47, 0xA4 });
+            this.m_ConnectionPointContainer.FindConnectionPoint(ref iid, out pCP);
+            this.m_ConnectionPoint = pCP;
             this.m_aEventSinkHelpers = new ArrayList();
         }
         public void add_OnTimer(__xnTimer_OnTimerEventHandler handler)
