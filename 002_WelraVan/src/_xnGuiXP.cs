@@ -1,7 +1,5 @@
 using System;
-using System.Drawing.Drawing2D;
 using System.Runtime.InteropServices;
-using Microsoft.Win32;
 
 
 namespace WelraVan
