@@ -228,7 +228,7 @@ Public Class Ciampalini
                 ' Convert.ToDateTime parses with the current culture, and LASTWRITE is saved with
                 ' startTime.ToString in the current culture, so the save and the parse must run
                 ' under the same culture.
-                lastDate = Convert.ToDateTime(Me(configurationIndex, "LASTWRITE", "").ToString)
+                lastDate = Convert.ToDateTime(Me(configurationIndex, "LASTWRITE", ""))
             Else
                 ' If no last write is found (first execution), sync all the records from 01/01/2000 on
                 lastDate = New DateTime(2000, 1, 1)
@@ -391,7 +391,7 @@ Public Class Ciampalini
             Dim lastDate As DateTime
             Dim listCount As Integer = 0
             If Me(configurationIndex, "LASTWRITE_PIPES", "").Trim.Length > 0 Then
-                lastDate = Convert.ToDateTime(Me(configurationIndex, "LASTWRITE_PIPES", "").ToString)
+                lastDate = Convert.ToDateTime(Me(configurationIndex, "LASTWRITE_PIPES", ""))
             Else
                 ' If no last write is found (first execution), sync all the records from 01/01/2000 on
                 lastDate = New DateTime(2000, 1, 1)
@@ -405,14 +405,14 @@ Public Class Ciampalini
                     Return False
                 End Try
                 ' READING ARTICLE FROM CONCEPT WITH CLASS CONDITION
-                Dim g As Query = New Query(Main.SqlHandler)
-                g.Sql.AppendLine("SELECT ART.* FROM A01_ART_ICO ART")
+                Dim q As Query = New Query(Main.SqlHandler)
+                q.Sql.AppendLine("SELECT ART.* FROM A01_ART_ICO ART")
                 ' Only articles with ARTUB = 1 are selected by this branch; the condition sits in
                 ' the join.
-                g.Sql.AppendLine("INNER JOIN A01_ART_FMT FMT ON ART.CDART = FMT.CDART AND ART.ARTUB = 1")
-                g.Sql.AppendLine("INNER JOIN TAB_MAT MAT ON ART.ARMAT = MAT.CDMAT")
-                g.Sql.AppendLine("WHERE FMT.DTINS >= @LASTDATE")
-                g.Sql.AppendLine("OR FMT.DTMDF >= @LASTDATE")
+                q.Sql.AppendLine("INNER JOIN A01_ART_FMT FMT ON ART.CDART = FMT.CDART AND ART.ARTUB = 1")
+                q.Sql.AppendLine("INNER JOIN TAB_MAT MAT ON ART.ARMAT = MAT.CDMAT")
+                q.Sql.AppendLine("WHERE FMT.DTINS >= @LASTDATE")
+                q.Sql.AppendLine("OR FMT.DTMDF >= @LASTDATE")
                 If Me(configurationIndex, "CLASS_FILTER", "").Length > 0 Then
                     ' Codes are split on commas, are not trimmed, and are each bound as their own
                     ' parameter. For example, "A,B" gives IN (@ARCLA0,@ARCLA1) with values "A" and
@@ -421,20 +421,20 @@ Public Class Ciampalini
                     Dim classParameters As New List(Of String)
                     For classIndex As Integer = 0 To classCodes.Length - 1
                         classParameters.Add("@ARCLA" & classIndex.ToString)
-                        g.Parameters.Add("ARCLA" & classIndex.ToString, classCodes(classIndex))
+                        q.Parameters.Add("ARCLA" & classIndex.ToString, classCodes(classIndex))
                     Next
                     ' UNION ALL keeps duplicates, so an article matching both branches is returned
                     ' and written twice. This branch has no FMT join and filters on the article's
                     ' own dates, so class-matched articles without a format row are included.
-                    g.Sql.AppendLine("UNION ALL")
-                    g.Sql.AppendLine("SELECT ART.* FROM A01_ART_ICO ART")
-                    g.Sql.AppendLine("WHERE ART.ARCLA IN (" & String.Join(",", classParameters) & ")")
-                    g.Sql.AppendLine("AND (ART.DTINS >= @LASTDATE")
-                    g.Sql.AppendLine("OR ART.DTMDF >= @LASTDATE )")
+                    q.Sql.AppendLine("UNION ALL")
+                    q.Sql.AppendLine("SELECT ART.* FROM A01_ART_ICO ART")
+                    q.Sql.AppendLine("WHERE ART.ARCLA IN (" & String.Join(",", classParameters) & ")")
+                    q.Sql.AppendLine("AND (ART.DTINS >= @LASTDATE")
+                    q.Sql.AppendLine("OR ART.DTMDF >= @LASTDATE )")
                 End If
                 ' One LASTDATE parameter serves both branches of the union.
-                g.Parameters.Add("LASTDATE", lastDate)
-                articleTable = g.Execute(Me(configurationIndex, "AZI", ""))
+                q.Parameters.Add("LASTDATE", lastDate)
+                articleTable = q.Execute(Me(configurationIndex, "AZI", ""))
             End Using
             If articleTable IsNot Nothing Then
                 If articleTable.Rows.Count > 0 Then
